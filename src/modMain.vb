@@ -17,9 +17,10 @@ Module modMain
             Exit Sub
         End If
         Dim epIn As EndPoint = New IPEndPoint(IPAddress.Any, 11002)
-        ' Every command goes out as a broadcast to port 50001. The device is picked out only by
-        ' the MAC in the header.
-        udpRep = New IPEndPoint(IPAddress.Broadcast, bPort)
+        ' Every command goes out as a broadcast to port 50001, or to the address that
+        ' IOCONTROL_TARGET names. The device is picked out only by the MAC in the header.
+        Dim sTarget As String = Environment.GetEnvironmentVariable("IOCONTROL_TARGET")
+        udpRep = New IPEndPoint(If(String.IsNullOrEmpty(sTarget), IPAddress.Broadcast, IPAddress.Parse(sTarget)), bPort)
 
         Dim sParams() As String
         Dim lchojne As Boolean
