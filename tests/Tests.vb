@@ -66,6 +66,12 @@ Public Class IOcontrolTests
     End Sub
 
     <Fact>
+    Public Sub DefaultsSendsTheLinesOfDefsCfg()
+        Dim lines = File.ReadAllLines(Path.Combine(Root, "src", "defs.cfg"))
+        Assert.Equal(Msg(Head, "PW ," & String.Join(",", lines) & ",SV,RT"), Run("DEFAULTS," & Mac).Single().Text)
+    End Sub
+
+    <Fact>
     Public Sub ArgumentChecks()
         ' No argument, or an empty MAC: the "MAC address?" box, and nothing sent.
         For Each arg In {Nothing, "0,"}
