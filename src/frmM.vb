@@ -1,14 +1,14 @@
 Public Class frmM
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-
+        subReset("00:08:DC:56:5A:F3")
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-
+        fnIOpin("00:08:DC:56:5A:F3", "0")
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-
+        fnIOpin("00:08:DC:56:5A:F3", "1")
     End Sub
 
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
@@ -26,7 +26,7 @@ Public Class frmM
     End Sub
 
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
-
+        subUstawPeryferia("00:08:DC:56:5A:F3")
     End Sub
 
     Private Sub frmM_Load(sender As Object, e As EventArgs) Handles MyBase.Load

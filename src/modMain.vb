@@ -71,6 +71,9 @@ Module modMain
             If UCase(sParams(0)) = "OUTPUTB" Then
                 suboutputB(sParams(1))
             End If
+            If UCase(sParams(0)) = "PANEL" Then
+                Application.Run(New frmM)
+            End If
 
         End If
 

@@ -72,6 +72,25 @@ Public Class IOcontrolTests
     End Sub
 
     <Fact>
+    Public Sub PanelButtonsSendForTheFixedMac()
+        ' Centres of Reset, "0", "1", 9600, 115200 and peryferia on the designer's 800x450 form;
+        ' under Mono the font's autoscale stretches them to the window's size.
+        Dim centres = {(115, 55), (118, 111), (119, 150), (323, 113), (323, 164), (280, 297)}
+        Dim got = Run("PANEL,01:02:03:04:05:06",
+                      Sub(p)
+                          Dim w = Xdo("search --sync --name ^frmM$").Split(vbLf)(0)
+                          Dim size = Xdo("getwindowgeometry --shell " & w).Split(vbLf).Select(Function(l) l.Split("="c)).ToDictionary(Function(kv) kv(0), Function(kv) CDbl(kv(1)))
+                          For Each c In centres
+                              Xdo($"mousemove --window {w} {CInt(c.Item1 * size("WIDTH") / 800)} {CInt(c.Item2 * size("HEIGHT") / 450)} click 1")
+                              Threading.Thread.Sleep(1500)
+                          Next
+                          p.Kill()
+                      End Sub)
+        Dim s9600 = "PW ,BR6,DB1,PR2,SB0,FL0,CA1,SV,RT"
+        Assert.Equal({"PW ,RT", "PW ,CA1,GA0,SV", "PW ,CA1,GA1,SV", s9600, "PW ,BR12,DB1,PR0,SB0,FL0,SV,RT", s9600, "PW ,CA1,GA0,SV"}.Select(Function(m) Msg(Head, m)), got.Select(Function(g) g.Text))
+    End Sub
+
+    <Fact>
     Public Sub ArgumentChecks()
         ' No argument, or an empty MAC: the "MAC address?" box, and nothing sent.
         For Each arg In {Nothing, "0,"}
