@@ -439,6 +439,7 @@ Module modMain
         Do While fileReader.EndOfStream = False
             KomendaOut &= fileReader.ReadLine & vbCrLf
         Loop
+        fileReader.Close()
         KomendaOut &= "SV" & vbCrLf
         KomendaOut &= "RT" & vbCrLf
 

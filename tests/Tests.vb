@@ -68,7 +68,26 @@ Public Class IOcontrolTests
     <Fact>
     Public Sub DefaultsSendsTheLinesOfDefsCfg()
         Dim lines = File.ReadAllLines(Path.Combine(Root, "src", "defs.cfg"))
-        Assert.Equal(Msg(Head, "PW ," & String.Join(",", lines) & ",SV,RT"), Run("DEFAULTS," & Mac).Single().Text)
+        ' Looks into /proc while the program runs, and keeps the times at which it held defs.cfg open.
+        Dim heldAt As Task(Of List(Of Date)) = Nothing
+        Dim got = Run("DEFAULTS," & Mac,
+                      Sub(p)
+                          Dim fds = $"/proc/{p.Id}/fd"
+                          heldAt = Task.Run(Function()
+                                                Dim times As New List(Of Date)
+                                                Do While Directory.Exists(fds)
+                                                    Dim t = Date.Now
+                                                    Try
+                                                        If Directory.GetFiles(fds).Any(Function(f) $"{New FileInfo(f).LinkTarget}".EndsWith("defs.cfg")) Then times.Add(t)
+                                                    Catch
+                                                    End Try
+                                                Loop
+                                                Return times
+                                            End Function)
+                      End Sub)
+        Assert.Equal(Msg(Head, "PW ," & String.Join(",", lines) & ",SV,RT"), got.Single().Text)
+        ' The file is read before the send, so it is closed once the datagram is here.
+        Assert.DoesNotContain(heldAt.Result, Function(t) t > got.Single().At)
     End Sub
 
     <Fact>
