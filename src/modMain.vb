@@ -16,16 +16,12 @@ Module modMain
             MsgBox("MAC address?")
             Exit Sub
         End If
-        Dim epIn As EndPoint = New IPEndPoint(IPAddress.Any, 11002)
         ' Every command goes out as a broadcast to port 50001, or to the address that
         ' IOCONTROL_TARGET names. The device is picked out only by the MAC in the header.
         Dim sTarget As String = Environment.GetEnvironmentVariable("IOCONTROL_TARGET")
         udpRep = New IPEndPoint(If(String.IsNullOrEmpty(sTarget), IPAddress.Broadcast, IPAddress.Parse(sTarget)), bPort)
 
         Dim sParams() As String
-        Dim lchojne As Boolean
-        Dim sWhazup As String
-        Dim strExePath As String
 
         ' The argument has the form "type,MAC[,local IP]". The MAC uses ':' separators, so it is
         ' not broken up by the split on commas.
@@ -38,8 +34,6 @@ Module modMain
             sckUDP.Bind(11002, IPAddress.Parse("0.0.0.0"))
         End If
 
-
-        Dim argument_string As String = sCmdLine(1)
 
         If UBound(sCmdLine) > 0 Then
             ' Both type and MAC are required, and an empty MAC field stops here.
@@ -106,7 +100,6 @@ Module modMain
 
     Public Function fnReset(ByVal strMC As String)
         czekaj()
-        Dim bzdet As Boolean
 
         ' The password is a single space, matching the "PW " line every other message starts with.
         Dim bTempRetMsg() As Byte = Reset(strMC, " ")
@@ -132,7 +125,6 @@ Module modMain
     Public Function fnIOpin(ByVal strMC As String, ByVal strSwitch As String) As Object
         Dim strKomenda As String
         Dim i As Object, strResult As String = ""
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsgBis(strSwitch)
 
@@ -160,7 +152,6 @@ Module modMain
     Public Function fnIOpinB(ByVal strMC As String, ByVal strSwitch As String) As Object
         Dim strKomenda As String
         Dim i As Object, strResult As String = ""
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsgBisB(strSwitch)
 
@@ -214,7 +205,6 @@ Module modMain
 
     Public Sub s115200(ByVal strMC As String)
         Dim strKomenda As String
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsg115200()
 
@@ -243,7 +233,6 @@ Module modMain
 
     Public Sub s9600(ByVal strMC As String)
         Dim strKomenda As String
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsg9600()
 
@@ -271,7 +260,6 @@ Module modMain
     End Sub
     Public Sub s115Dryer(ByVal strMC As String)
         Dim strKomenda As String
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsg115Dryer()
 
@@ -299,7 +287,6 @@ Module modMain
     End Sub
     Public Sub sDefaults(ByVal strMC As String)
         Dim strKomenda As String
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsgDefaults()
 
@@ -327,7 +314,6 @@ Module modMain
     End Sub
     Public Sub s115(ByVal strMC As String)
         Dim strKomenda As String
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsg115()
 
@@ -357,7 +343,6 @@ Module modMain
         Dim KomendaOut As String = ""
 
         KomendaOut = "PW" & " " & vbCrLf
-        Dim predkosc As String = ""
         KomendaOut &= "BR12" & vbCrLf
         KomendaOut &= "DB1" & vbCrLf
         KomendaOut &= "PR0" & vbCrLf
@@ -374,7 +359,6 @@ Module modMain
         Dim KomendaOut As String = ""
 
         KomendaOut = "PW" & " " & vbCrLf
-        Dim predkosc As String = ""
         KomendaOut &= "BR6" & vbCrLf
         KomendaOut &= "DB1" & vbCrLf
         KomendaOut &= "PR2" & vbCrLf
@@ -392,7 +376,6 @@ Module modMain
         Dim KomendaOut As String = ""
 
         KomendaOut = "PW" & " " & vbCrLf
-        Dim predkosc As String = ""
         KomendaOut &= "BR12" & vbCrLf
         KomendaOut &= "DB1" & vbCrLf
         KomendaOut &= "PR2" & vbCrLf
@@ -410,7 +393,6 @@ Module modMain
         Dim KomendaOut As String = ""
 
         KomendaOut = "PW" & " " & vbCrLf
-        Dim predkosc As String = ""
         KomendaOut &= "BR12" & vbCrLf
         KomendaOut &= "DB1" & vbCrLf
         KomendaOut &= "PR2" & vbCrLf
@@ -428,8 +410,6 @@ Module modMain
         Dim KomendaOut As String = ""
 
         KomendaOut = "PW" & " " & vbCrLf
-        Dim predkosc As String = ""
-        Dim st As String
         ' Each line of defs.cfg next to the executable is sent unchanged between the "PW " line
         ' and SV/RT. A missing file makes StreamReader throw. An empty file still sends PW, SV and
         ' RT.
@@ -451,7 +431,6 @@ Module modMain
         Dim KomendaOut As String = ""
 
         KomendaOut = "PW" & " " & vbCrLf
-        Dim predkosc As String = ""
         ' Uses the E-prefixed commands rather than the BR/DB/PR/SB/FL set used by the serial speed
         ' messages.
         KomendaOut &= "EB10" & vbCrLf
@@ -468,7 +447,6 @@ Module modMain
     End Function
     Public Sub subUstawMaMODBUS_speed(ByVal strMAC)
         Dim strKomenda As String
-        Dim bBufOut() As Byte
 
         strKomenda = CalcSetMsg38400()
 
