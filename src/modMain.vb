@@ -54,7 +54,7 @@ Module modMain
                 subUstawMaMODBUS_speed(sParams(1))
             End If
             If UCase(sParams(0)) = "DEFAULTS" Then
-                subUstawDefauts(sParams(1))
+                subUstawDefaults(sParams(1))
             End If
             If UCase(sParams(0)) = "DRYER115" Then
                 subUstaw115Dryer(sParams(1))
@@ -110,14 +110,14 @@ Module modMain
 
     Private Function Reset(ByVal mac As String, ByVal pwd As String) As Byte()
         Dim baMac() As Byte = prefix_MA(mac)
-        Dim reposne As String = "PW" & pwd & vbCrLf & "RT" & vbCrLf
-        Dim baResponse() As Byte = ASCIIEncoding.ASCII.GetBytes(reposne)
+        Dim strKomenda As String = "PW" & pwd & vbCrLf & "RT" & vbCrLf
+        Dim baMSG() As Byte = ASCIIEncoding.ASCII.GetBytes(strKomenda)
 
         ' Header plus "PW \r\nRT\r\n" gives 10 + 9 = 19 bytes when the password is a single space.
-        Dim bufor(baMac.Length + baResponse.Length - 1) As Byte
+        Dim bufor(baMac.Length + baMSG.Length - 1) As Byte
 
         Array.ConstrainedCopy(baMac, 0, bufor, 0, baMac.Length)
-        Array.ConstrainedCopy(baResponse, 0, bufor, baMac.Length, baResponse.Length)
+        Array.ConstrainedCopy(baMSG, 0, bufor, baMac.Length, baMSG.Length)
 
         Return bufor
     End Function
@@ -413,9 +413,9 @@ Module modMain
         ' Each line of defs.cfg next to the executable is sent unchanged between the "PW " line
         ' and SV/RT. A missing file makes StreamReader throw. An empty file still sends PW, SV and
         ' RT.
-        Dim dStrumyczek As String = Application.StartupPath & "\defs.cfg"
+        Dim strDefsPath As String = Application.StartupPath & "\defs.cfg"
         Dim fileReader As System.IO.StreamReader
-        fileReader = New System.IO.StreamReader(dStrumyczek)
+        fileReader = New System.IO.StreamReader(strDefsPath)
         Do While fileReader.EndOfStream = False
             KomendaOut &= fileReader.ReadLine & vbCrLf
         Loop
@@ -504,7 +504,7 @@ Module modMain
 
 
     End Sub
-    Public Sub subUstawDefauts(ByVal strMAC)
+    Public Sub subUstawDefaults(ByVal strMAC)
         sDefaults(strMAC)
         System.Threading.Thread.Sleep(1600)
 
